@@ -156,11 +156,11 @@ Public Class KNX_connection
         Dim funkNr As Integer
 
         funkNr = getFunkNr(funk)
-        adress = arrAdress(funkNr)
 
-        ' Only function numbers 0 to 12 are read from the bus, and the result is cached in arrStat
-        ' so toggle can flip from the last known state.
-        If funkNr >= 0 And funkNr < arrFunk.Length - 1 Then
+        ' Every function is read from the bus, and the result is cached in arrStat so toggle can
+        ' flip from the last known state.
+        If funkNr >= 0 And funkNr < arrFunk.Length Then
+            adress = arrAdress(funkNr)
             Try
                 Dim te As Object
                 te = knx.read(adress)
@@ -331,11 +331,10 @@ Public Class KNX_connection
     End Function
 
     ''' <summary>
-    ''' Only "F" codes give a number, so "F4" returns 4. For an "A" code the remaining text is not
-    ''' numeric and the conversion throws.
+    ''' The code's index in arrFunk, so "F4" returns 4 and "A3" 10; an unknown code returns -1.
     ''' </summary>
     Private Function getFunkNr(ByVal funk As String) As Integer
-        Return funk.Replace("F", "")
+        Return Array.IndexOf(arrFunk, funk)
     End Function
 
 #End Region

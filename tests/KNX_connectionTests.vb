@@ -49,6 +49,16 @@ Public Class KNX_connectionTests
     End Sub
 
     <Fact>
+    Public Sub ReadGivesTheConvertedValueOnTheBus()
+        house.toggle("F4")
+        Assert.Equal("1", house.read("F4"))
+        house.volUp()
+        Assert.Equal("10", house.read("A3"))
+        Assert.Equal("0", house.read("A6"))
+        Assert.Equal("-", house.read("X9"))
+    End Sub
+
+    <Fact>
     Public Sub SendSceneWritesTheSceneValueOneLower()
         house.sendScene("F2")
         Assert.Equal(New Byte() {3}, bus.read("15/7/6"))
