@@ -1,5 +1,3 @@
-Imports Xunit
-
 ' Every test shares one in-memory bus and My.Settings, so none runs in parallel.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
