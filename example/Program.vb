@@ -6,10 +6,10 @@ Module Program
         Dim house As Object = New MyHouse.MyHouse.KNX_connection
         Dim line As String = Console.ReadLine()
         Do While line IsNot Nothing
-            Dim name As String = line.Split(" "c, 2)(0)
-            Dim args As Object() = If(line.Contains(" "), line.Split(" "c, 2)(1).Split(";"c), New Object() {})
+            Dim parts As String() = line.Split(" "c, 2)
+            Dim args As Object() = If(parts.Length > 1, parts(1).Split(";"c), New Object() {})
             Try
-                Console.WriteLine(CallByName(house, name, CallType.Method, args))
+                Console.WriteLine(CallByName(house, parts(0), CallType.Method, args))
             Catch ex As Exception
                 Console.WriteLine(ex.Message)
             End Try
