@@ -179,8 +179,8 @@ Public Class KNX_connection
         funkNr = getFunkNr(funk)
         If funkNr >= 1 And funkNr <= 3 Then
             ' The stored scene value is sent one lower, so a setting of "2" goes out as 1 (DPT
-            ' 5.001). Only F1 to F3 send scenes.
-            knx.write(arrAdress(funkNr), convert.toDPT("5.001", CDbl(arrSceneValue(funkNr)) - 1), False)
+            ' 17.001, scene number). Only F1 to F3 send scenes.
+            knx.write(arrAdress(funkNr), convert.toDPT("17.001", CDbl(arrSceneValue(funkNr)) - 1), False)
         End If
     End Sub
 

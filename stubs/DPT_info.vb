@@ -5,10 +5,17 @@ Namespace DPT_info.DPT_info
 
     Public Class DPT_conversion
 
-        ' 5.001 (scaling): 0..100 % to one byte 0..255.
+        ' 5.001 (scaling): 0..100 % to one byte 0..255. 17.001 (scene number): 0..63 as the byte itself.
         Public Function toDPT(ByVal dpt As String, ByVal value As Double) As Byte()
-            If dpt <> "5.001" Then Throw New NotSupportedException("DPT " & dpt)
-            Return New Byte() {CByte(Math.Round(value * 255 / 100, MidpointRounding.AwayFromZero))}
+            Select Case dpt
+                Case "5.001"
+                    Return New Byte() {CByte(Math.Round(value * 255 / 100, MidpointRounding.AwayFromZero))}
+                Case "17.001"
+                    If value < 0 Or value > 63 Then Throw New ArgumentOutOfRangeException(NameOf(value))
+                    Return New Byte() {CByte(value)}
+                Case Else
+                    Throw New NotSupportedException("DPT " & dpt)
+            End Select
         End Function
 
         ' 1.001 gives "0" or "1", 5.001 a whole percentage (with " %" when unit is True), 16.000

@@ -57,9 +57,9 @@ Public Class KNX_connectionTests
     End Sub
 
     <Fact>
-    Public Sub SendSceneWritesTheSceneValueOneLower()
+    Public Sub SendSceneWritesTheSceneNumberOneLower()
         house.sendScene("F2")
-        Assert.Equal(New Byte() {3}, bus.read("15/7/6"))
+        Assert.Equal(New Byte() {1}, bus.read("15/7/6"))
     End Sub
 
     <Fact>
