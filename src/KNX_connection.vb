@@ -157,19 +157,19 @@ Public Class KNX_connection
 
         funkNr = getFunkNr(funk)
 
-        ' Every function is read from the bus, and the result is cached in arrStat so toggle can
-        ' flip from the last known state.
+        ' Every function is read from the bus, and a value read is cached in arrStat so toggle can
+        ' flip from the last known state. A failed read gives "-" and leaves the cache alone.
         If funkNr >= 0 And funkNr < arrFunk.Length Then
             adress = arrAdress(funkNr)
             Try
                 Dim te As Object
                 te = knx.read(adress)
                 retur = konvertera(te, funk)
+                arrStat(funkNr) = retur
 
             Catch ex As Exception
-                retur = "0"
+                retur = "-"
             End Try
-            arrStat(funkNr) = retur
         End If
         Return (retur)
     End Function

@@ -52,7 +52,7 @@ Public Class KNX_connectionTests
         Assert.Equal("1", house.read("F4"))
         house.volUp()
         Assert.Equal("10", house.read("A3"))
-        Assert.Equal("0", house.read("A6"))
+        Assert.Equal("-", house.read("A6"))
         Assert.Equal("-", house.read("X9"))
     End Sub
 
