@@ -162,9 +162,7 @@ Public Class KNX_connection
         If funkNr >= 0 And funkNr < arrFunk.Length Then
             adress = arrAdress(funkNr)
             Try
-                Dim te As Object
-                te = knx.read(adress)
-                retur = konvertera(te, funk)
+                retur = konvertera(knx.read(adress), funk)
                 arrStat(funkNr) = retur
 
             Catch ex As Exception
