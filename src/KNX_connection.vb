@@ -210,27 +210,27 @@ Public Class KNX_connection
     End Function
 
     <ComVisible(True)> Public Sub sendMusic(ByVal funk As String)
-        Dim adress As Integer = -1
+        Dim funkNr As Integer = -1
         Dim value As String = "-"
         ' Music commands are case-insensitive. An unknown command writes nothing.
         Select Case UCase(funk)
             Case "PLAY"
-                adress = 8
+                funkNr = 8
                 value = "1"
             Case "STOP"
-                adress = 8
+                funkNr = 8
                 value = "0"
             Case "NEXT"
-                adress = 9
+                funkNr = 9
                 value = "1"
             Case "PREV"
-                adress = 9
+                funkNr = 9
                 value = "0"
         End Select
 
 
-        If value <> "-" And adress <> -1 Then
-            knx.write(arrAdress(adress), value, True)
+        If value <> "-" And funkNr <> -1 Then
+            knx.write(arrAdress(funkNr), value, True)
         End If
     End Sub
 
